@@ -1,4 +1,4 @@
-' A stand-in for AutoCAD: what src/Class1.vb calls, on an in-memory drawing, and a command line.
+' A stand-in for AutoCAD: an in-memory drawing and a command line.
 
 Public Module CommandLine
     Sub Main(args As String())
@@ -118,7 +118,6 @@ Namespace DatabaseServices
     Public Class Database
         Friend ReadOnly Objects As New List(Of DBObject)
         Public ReadOnly Property BlockTableId As ObjectId = Add(New BlockTable)
-        ' Model space holds every entity.
         Public ReadOnly Property CurrentSpaceId As ObjectId = Add(New BlockTableRecord With {.Database = Me})
         Public ReadOnly Property TransactionManager As New TransactionManager With {.Database = Me}
         ' Objects are numbered 1, 2, 3... in the order they enter the drawing.
