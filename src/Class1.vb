@@ -6,7 +6,7 @@ Imports Autodesk.AutoCAD.Geometry
 
 Public Class Class1
     <CommandMethod("c2p")> _
-    Public Sub CircleToPloyline()
+    Public Sub CircleToPolyline()
         Dim doc As Document = Application.DocumentManager.MdiActiveDocument
         Dim db As Database = doc.Database
         Dim ed As Editor = doc.Editor
