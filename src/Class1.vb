@@ -96,8 +96,8 @@ Public Class Class1
                 Dim id As ObjectId = pEntRes.ObjectId
                 Dim tran As Transaction = db.TransactionManager.StartTransaction()
                 ' Passing True also opens an erased entity.
-                Dim ent As Entity = CType(tran.GetObject(id, OpenMode.ForRead, True), Entity)
-                ed.WriteMessage("实体ObjectId为：" + ent.ObjectId.ToString() + "实体类型为：" + ent.[GetType]().FullName)
+                Dim ent As Entity = tran.GetObject(id, OpenMode.ForRead, True)
+                ed.WriteMessage("实体ObjectId为：" + ent.ObjectId.ToString() + "实体类型为：" + ent.GetType().FullName)
                 tran.Commit()
                 tran.Dispose()
             End If
